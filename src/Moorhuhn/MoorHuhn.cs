@@ -281,6 +281,7 @@ public class Main : System.Windows.Forms.Form
         {
             applicationDirectory += "\\";
         }
+        LoadHighScore();
 
         // All layout rectangles are computed once from the form size at this point. A later resize
         // does not move them.
@@ -455,9 +456,8 @@ public class Main : System.Windows.Forms.Form
                 {
                     DrawTransparent(g, bulletImages[Convert.ToInt32(score.Substring(i, 1))], gameOverScoreRect[i]);
                 }
-                // The high score image is drawn when the stored value is at least the current
-                // score.
-                if (highScoreValue >= Convert.ToInt32(score))
+                // The high score image is drawn when the score reaches the stored high score.
+                if (Convert.ToInt32(score) >= highScoreValue)
                 {
                     DrawTransparent(g, HiScoreImage, HiScoreImageRect);
                 }
@@ -570,7 +570,8 @@ public class Main : System.Windows.Forms.Form
         mouseClick = new Rectangle(e.X, e.Y, 5, 5);
 
         // Retry restores the round values and sets justStarted so the next paint replays the
-        // intro. It enables timer1 and timer2 again because the game-over path turned them off.
+        // intro. It enables timer1 and timer2 again because the game-over path turned them off,
+        // and ends the tap there, so it costs no bullet.
         if (!running && retryGameOverImageRect.IntersectsWith(mouseClick))
         {
             score = "00000";
@@ -581,6 +582,7 @@ public class Main : System.Windows.Forms.Form
             justStarted = true;
             timer1.Enabled = true;
             timer2.Enabled = true;
+            return;
         }
 
         if (!running && quitGameOverImageRect.IntersectsWith(mouseClick))
@@ -642,6 +644,11 @@ public class Main : System.Windows.Forms.Form
         {
             running = false;
             timer2.Enabled = false;
+            if (Convert.ToInt32(score) > highScoreValue)
+            {
+                SaveHighScore();
+                LoadHighScore();
+            }
         }
         time_seconds--;
         // Splits the seconds into a minute digit and two second digits. For example, 179 gives
@@ -695,11 +702,13 @@ public class Main : System.Windows.Forms.Form
     }
 
     /// <summary>
-    /// Losing focus ends the application.
+    /// Losing focus ends the application. Closing the form takes its focus too, so a form that is
+    /// already being disposed does not call Exit again.
     /// </summary>
     private void Main_LostFocus(object sender, EventArgs e)
     {
-        Application.Exit();
+        if (!Disposing)
+            Application.Exit();
     }
 }
 }
