@@ -55,7 +55,7 @@ namespace MoorHuhn.Tests
             finally { dup2(saved, 2); close(saved); }
             return File.ReadAllText(path);
         }
-        static string Sound(string name, int times = 1)
+        static string Reported(string name, int times = 1)
         {
             long size = typeof(Main).Assembly.GetManifestResourceStream("MoorHuhn." + name + ".wav").Length;
             string line = "PlaySound: WAVE of " + size + " bytes\n";
@@ -87,7 +87,7 @@ namespace MoorHuhn.Tests
                 main.Show();
                 Assert.True(main.Visible);
                 Bitmap screen = null;
-                Assert.Equal(Sound("beep", 6), Played(() => screen = Paint(main)));
+                Assert.Equal(Reported("beep", 6), Played(() => screen = Paint(main)));
                 Assert.False(Get<bool>(main, "justStarted"));
                 Assert.Equal(Art("score"), At(screen, Get<Rectangle>(main, "scoreTextRect")));
                 Assert.Equal(Art("time"), At(screen, Get<Rectangle>(main, "timeTextRect")));
@@ -128,7 +128,7 @@ namespace MoorHuhn.Tests
             MoorHuhn small = Bird(main, new Rectangle(120, 120, 22, 35), klein: true);
             MoorHuhn missed = Bird(main, new Rectangle(10, 300, 49, 77));
 
-            Assert.Equal(Sound("schuss2"), Played(() => Tap(main, new Point(125, 125))));
+            Assert.Equal(Reported("schuss2"), Played(() => Tap(main, new Point(125, 125))));
             Assert.Equal(4, Get<int>(main, "bullets"));
             Assert.Equal("00025", Get<string>(main, "score"));
             Assert.False(missed.dying);
@@ -144,7 +144,7 @@ namespace MoorHuhn.Tests
             var main = Playing();
             MoorHuhn huhn = Bird(main, new Rectangle(100, 100, 49, 77));
             Set(main, "bullets", 0);
-            Assert.Equal(Sound("empty"), Played(() => Tap(main, new Point(110, 110))));
+            Assert.Equal(Reported("empty"), Played(() => Tap(main, new Point(110, 110))));
             Assert.False(huhn.dying);
             Assert.Equal("00000", Get<string>(main, "score"));
             Assert.Equal(0, Get<int>(main, "bullets"));
@@ -155,7 +155,7 @@ namespace MoorHuhn.Tests
         {
             var main = Playing();
             Set(main, "bullets", 0);
-            Assert.Equal(Sound("reload"), Played(() => Tap(main, Centre(Get<Rectangle>(main, "ammoImageRect")))));
+            Assert.Equal(Reported("reload"), Played(() => Tap(main, Centre(Get<Rectangle>(main, "ammoImageRect")))));
             Assert.Equal(5, Get<int>(main, "bullets"));
         }
 
@@ -250,7 +250,7 @@ namespace MoorHuhn.Tests
             Assert.True(Get<bool>(main, "running"));
             Assert.True(Get<Timer>(main, "timer1").Enabled);
             Assert.True(Get<Timer>(main, "timer2").Enabled);
-            Assert.Equal(Sound("beep", 6), Played(() => Paint(main)));
+            Assert.Equal(Reported("beep", 6), Played(() => Paint(main)));
         }
 
         [Fact]
@@ -272,10 +272,10 @@ namespace MoorHuhn.Tests
         public void SoundPlaysFromMemoryUnlessDisabled()
         {
             var shot = new Sound(typeof(Main).Assembly.GetManifestResourceStream("MoorHuhn.schuss2.wav"));
-            Assert.Equal(Sound("schuss2"), Played(shot.Play));
-            global::MoorHuhn.Sound.Enabled = false;
+            Assert.Equal(Reported("schuss2"), Played(shot.Play));
+            Sound.Enabled = false;
             try { Assert.Equal("", Played(shot.Play)); }
-            finally { global::MoorHuhn.Sound.Enabled = true; }
+            finally { Sound.Enabled = true; }
         }
     }
 }
