@@ -493,7 +493,8 @@ public class Main : System.Windows.Forms.Form
 
             // The screen coordinates are swapped for movement: rightLeftSpeed moves birds along Y
             // and upDownSpeed drifts them along X, in the direction set by the up flag. A hit bird
-            // instead moves 10 pixels toward smaller X each tick.
+            // instead moves 10 pixels toward smaller X each tick and is marked dead once it has
+            // fallen past X 0.
             if (huhn.direction == 0)
             {
                 // A direction-0 bird keeps moving until it is fully past the top edge (Y at or
@@ -503,6 +504,7 @@ public class Main : System.Windows.Forms.Form
                     if (huhn.dying)
                     {
                         huhn.rect.X -= 10;
+                        huhn.dead = huhn.rect.Right < 0;
                     }
                     else
                     {
@@ -527,6 +529,7 @@ public class Main : System.Windows.Forms.Form
                     if (huhn.dying)
                     {
                         huhn.rect.X -= 10;
+                        huhn.dead = huhn.rect.Right < 0;
                     }
                     else
                     {
@@ -569,9 +572,10 @@ public class Main : System.Windows.Forms.Form
         // buttons, the ammo icon, the birds and the bonus target.
         mouseClick = new Rectangle(e.X, e.Y, 5, 5);
 
-        // Retry restores the round values and sets justStarted so the next paint replays the
-        // intro. It enables timer1 and timer2 again because the game-over path turned them off,
-        // and ends the tap there, so it costs no bullet.
+        // Retry restores the round values, the bird speed and the single starting bird, and sets
+        // justStarted so the next paint replays the intro. It enables timer1 and timer2 again
+        // because the game-over path turned them off, and ends the tap there, so it costs no
+        // bullet.
         if (!running && retryGameOverImageRect.IntersectsWith(mouseClick))
         {
             score = "00000";
@@ -579,6 +583,10 @@ public class Main : System.Windows.Forms.Form
             bullets = 5;
             running = true;
             time_seconds = 180;
+            rightLeftSpeed = 10;
+            moorHuehner.Clear();
+            moorHuehner.Add(new MoorHuhn());
+            tick = 0;
             justStarted = true;
             timer1.Enabled = true;
             timer2.Enabled = true;
@@ -588,6 +596,12 @@ public class Main : System.Windows.Forms.Form
         if (!running && quitGameOverImageRect.IntersectsWith(mouseClick))
         {
             Application.Exit();
+        }
+
+        // Once the round is over, a tap only works the two buttons above.
+        if (!running)
+        {
+            return;
         }
 
         // Reloading sets 6 instead of 5 because the same tap then falls through to the shot branch
@@ -612,11 +626,11 @@ public class Main : System.Windows.Forms.Form
 
             bullets--;
 
-            // Every bird under the tap is marked dying and scored: 15 points when klein is set, 10
-            // otherwise. For example, "00040" plus 15 becomes "00055".
+            // Every bird under the tap that is not already falling is marked dying and scored: 15
+            // points when klein is set, 10 otherwise. For example, "00040" plus 15 becomes "00055".
             foreach (MoorHuhn huhn in moorHuehner)
             {
-                if (huhn.rect.IntersectsWith(mouseClick))
+                if (!huhn.dying && huhn.rect.IntersectsWith(mouseClick))
                 {
                     huhn.dying = true;
                     if (huhn.klein)
@@ -759,6 +773,11 @@ namespace MoorHuhn
 public class Sound
 {
     private byte[] soundBytes;
+    /// <summary>
+    /// Keeps soundBytes in place for as long as the Sound lives, because an asynchronous PlaySound
+    /// goes on reading the array after the call returns.
+    /// </summary>
+    private System.Runtime.InteropServices.GCHandle pinnedBytes;
 
     [System.Runtime.InteropServices.DllImport("CoreDll.DLL", EntryPoint = "PlaySound", SetLastError = true)]
     private static extern int WCE_PlaySoundBytes(byte[] szSound, IntPtr hMod, int flags);
@@ -769,6 +788,7 @@ public class Sound
         // support Length.
         soundBytes = new byte[soundStream.Length];
         soundStream.Read(soundBytes, 0, (int)soundStream.Length);
+        pinnedBytes = System.Runtime.InteropServices.GCHandle.Alloc(soundBytes, System.Runtime.InteropServices.GCHandleType.Pinned);
     }
 
     public void Play()

@@ -132,10 +132,16 @@ namespace MoorHuhn.Tests
             Assert.Equal(4, Get<int>(main, "bullets"));
             Assert.Equal("00025", Get<string>(main, "score"));
             Assert.False(missed.dying);
+            Played(() => Tap(main, new Point(125, 125)));
+            Assert.Equal("00025", Get<string>(main, "score"));
 
             Tick(main, "timer1");
             Assert.Equal(10, small.actualImage);
             Assert.Equal(new Point(90, 100), big.rect.Location);
+            for (int i = 0; i < 14; i++) Tick(main, "timer1");
+            var birds = Get<List<MoorHuhn>>(main, "moorHuehner");
+            Assert.DoesNotContain(big, birds);
+            Assert.DoesNotContain(small, birds);
         }
 
         [Fact]
@@ -197,6 +203,11 @@ namespace MoorHuhn.Tests
             Assert.Equal(Art("go_retry"), At(screen, Get<Rectangle>(main, "retryGameOverImageRect")));
             Assert.Equal(Art("big0"), At(screen, Get<Rectangle[]>(main, "gameOverScoreRect")[0]));
             Assert.False(Get<Timer>(main, "timer1").Enabled);
+
+            MoorHuhn huhn = Bird(main, new Rectangle(100, 100, 49, 77));
+            Assert.Equal("", Played(() => Tap(main, new Point(110, 110))));
+            Assert.False(huhn.dying);
+            Assert.Equal("00000", Get<string>(main, "score"));
         }
 
         [Fact]
@@ -239,11 +250,15 @@ namespace MoorHuhn.Tests
             var main = Playing();
             Set(main, "score", "00120");
             Set(main, "bullets", 2);
+            MoorHuhn old = Bird(main, new Rectangle(100, 0, 49, 77));
+            Tick(main, "timer5");
             Set(main, "time_seconds", 0);
             Tick(main, "timer2");
             Paint(main);
 
             Tap(main, Centre(Get<Rectangle>(main, "retryGameOverImageRect")));
+            Assert.Equal(10, main.rightLeftSpeed);
+            Assert.NotSame(old, Assert.Single(Get<List<MoorHuhn>>(main, "moorHuehner")));
             Assert.Equal("00000", Get<string>(main, "score"));
             Assert.Equal("300", Get<string>(main, "time"));
             Assert.Equal(5, Get<int>(main, "bullets"));
