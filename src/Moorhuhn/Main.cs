@@ -48,7 +48,7 @@ public class Main : System.Windows.Forms.Form
     private Image scoreText;
     private Image timeText;
     private Image ammoImage;
-    private Image dP;
+    private Image colonImage;
     private Image frontImage;
     private Image gameOverImage;
     private Image scGameOverImage;
@@ -62,7 +62,7 @@ public class Main : System.Windows.Forms.Form
     private Rectangle timeTextRect;
     private Rectangle ammoImageRect;
     private Rectangle bulletCountRect;
-    private Rectangle dPRect;
+    private Rectangle colonImageRect;
     private Rectangle gameOverImageRect;
     private Rectangle scGameOverImageRect;
     private Rectangle HiScoreImageRect;
@@ -268,7 +268,7 @@ public class Main : System.Windows.Forms.Form
         HiScoreImage = new Bitmap(assembly.GetManifestResourceStream("MoorHuhn.highscore.gif"));
         retryGameOverImage = new Bitmap(assembly.GetManifestResourceStream("MoorHuhn.go_retry.gif"));
         quitGameOverImage = new Bitmap(assembly.GetManifestResourceStream("MoorHuhn.go_quit.gif"));
-        dP = new Bitmap(assembly.GetManifestResourceStream("MoorHuhn.dp.gif"));
+        colonImage = new Bitmap(assembly.GetManifestResourceStream("MoorHuhn.dp.gif"));
         moorFrontImage = new Bitmap(assembly.GetManifestResourceStream("MoorHuhn.moor_front.gif"));
 
         // Takes the folder of the running module so the high score file can be found next to the
@@ -296,7 +296,7 @@ public class Main : System.Windows.Forms.Form
         quitGameOverImageRect = new Rectangle(Width / 2 - 150, Height / 2 - 92, 38, 185);
         bulletCountRect = new Rectangle(0, Height - 145, 69, 100);
         moorFrontImageRect = new Rectangle(frontX, frontY, 30, 35);
-        dPRect = new Rectangle(Width - 50, 90, 30, 20);
+        colonImageRect = new Rectangle(Width - 50, 90, 30, 20);
 
         for (int i = 0; i < 5; i++)
         {
@@ -408,7 +408,7 @@ public class Main : System.Windows.Forms.Form
                 DrawTransparent(g, scoreText, scoreTextRect);
                 DrawTransparent(g, timeText, timeTextRect);
                 DrawTransparent(g, ammoImage, ammoImageRect);
-                DrawTransparent(g, dP, dPRect);
+                DrawTransparent(g, colonImage, colonImageRect);
                 for (int i = 0; i < 5; i++)
                 {
                     // Each character of score is converted to its digit and used as an array
