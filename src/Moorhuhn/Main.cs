@@ -204,7 +204,7 @@ public class Main : System.Windows.Forms.Form
     public int rightLeftSpeed = 10;
     private string highScoreFile = "highscore.bin";
     /// <summary>
-    /// Bird sprites are 49×77, and timer1 uses the 77 as the distance past the top edge.
+    /// Bird sprites are 49×77, and timer1 uses that height as the distance past the top edge.
     /// </summary>
     private Rectangle chickenRect = new Rectangle(0, 0, 49, 77);
     /// <summary>
@@ -498,8 +498,8 @@ public class Main : System.Windows.Forms.Form
             if (huhn.direction == 0)
             {
                 // A direction-0 bird keeps moving until it is fully past the top edge (Y at or
-                // below -77) and X is not beyond Width. Then it is marked dead.
-                if (huhn.rect.Y > -77 || huhn.rect.X > Width)
+                // below minus the sprite height) and X is not beyond Width. Then it is marked dead.
+                if (huhn.rect.Y > -chickenRect.Height || huhn.rect.X > Width)
                 {
                     if (huhn.dying)
                     {
