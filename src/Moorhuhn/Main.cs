@@ -787,7 +787,7 @@ public class Sound
         // The whole stream is read into one array sized from its Length, so the stream must
         // support Length.
         soundBytes = new byte[soundStream.Length];
-        soundStream.Read(soundBytes, 0, (int)soundStream.Length);
+        soundStream.Read(soundBytes, 0, soundBytes.Length);
         pinnedBytes = System.Runtime.InteropServices.GCHandle.Alloc(soundBytes, System.Runtime.InteropServices.GCHandleType.Pinned);
     }
 
